@@ -2,7 +2,6 @@ Imports System.Text
 Imports System.Text.RegularExpressions
 
 Partial Friend Class RegExpFilter
-    Const IOERROR_MESSAGE As String = "HTMLファイルに書き込みできません" & vbCrLf & "ファイルが使用中でないか確認して下さい"
 
     Public Function InsertPadding(ByVal FilePath As String, ByVal PLeft As Single, ByVal PageWidth As String, ByVal IsFixWidth As Boolean) As Integer
         Dim iBuf As Integer

@@ -3,9 +3,6 @@ Imports VBScript_RegExp_55
 
 Partial Friend Class RegExpFilter
 
-    Const IOERROR_MESSAGE As String = "HTMLファイルに書き込みできません" & Chr(13) & Chr(10) _
-         & "ファイルが使用中でないか確認して下さい"
-
     '///////////////////////////////////////////////////////////////////////////
     '  名前: EdinetOptions
     '  機能: Edione用オプション

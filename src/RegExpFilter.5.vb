@@ -1,8 +1,6 @@
 Imports VBScript_RegExp_55
 
 Friend Partial Class RegExpFilter
-    Const IOERROR_MESSAGE As String = "HTMLファイルに書き込みできません" & vbCrLf & _
-        "ファイルが使用中でないか確認して下さい"
     Public Function ColGroupingInner(ByVal FilePath As String) As Integer
         Dim objctHtml As String
         Dim Matchs As MatchCollection

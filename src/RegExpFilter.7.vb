@@ -5,9 +5,6 @@ Imports System.Runtime.InteropServices
 Partial Class RegExpFilter
 
     Private Const ERROR_TITLE As String = "軽々HTML"
-    Private Const IOERROR_MESSAGE As String = _
-        "HTMLファイルに書き込みできません" & Chr(13) & Chr(10) & _
-        "ファイルが使用中でないか確認して下さい"
 
     Public Function MergeStyle(ByVal FilePath As String) As Integer
         Dim bufHTML As String

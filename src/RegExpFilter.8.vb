@@ -3,8 +3,6 @@ Option Explicit On
 
 Partial Friend Class RegExpFilter
 
-    Private Const IOERROR_MESSAGE As String = "HTMLファイルに書き込みできません" & vbCrLf & "ファイルが使用中でないか確認して下さい"
-
     Public Function OrganizeTags(ByVal FilePath As String, ByVal IsWebSpacing As Boolean) As Integer
         Dim Html As String
         Dim Repl As Integer

@@ -5,8 +5,6 @@ Imports VB = Microsoft.VisualBasic
 
 Partial Friend Class RegExpFilter
 
-	Const IOERROR_MESSAGE As String = "HTMLファイルに書き込みできません" & Chr(13) & Chr(10) & "ファイルが使用中でないか確認して下さい"
-
 	Public Function ChangeImgSrc(ByVal FilePath As String, ByVal NewSrc As String, ByVal ImgName As String) As Integer
 
 	Dim Str As String
