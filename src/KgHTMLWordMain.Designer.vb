@@ -69,7 +69,7 @@ Partial Class KgHTMLWordMain
     Friend WithEvents txtRefresh As System.Windows.Forms.TextBox
     Friend WithEvents Label12 As System.Windows.Forms.Label
     Friend WithEvents txtRobot As System.Windows.Forms.TextBox
-    Friend WithEvents txtReport As System.Windows.Forms.TextBox
+    Friend WithEvents txtReport As ReportTextBox
     Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
     Friend WithEvents btnStart As System.Windows.Forms.Button
     Friend WithEvents btnCancel As System.Windows.Forms.Button
@@ -129,7 +129,7 @@ Partial Class KgHTMLWordMain
         Me.txtRefresh = New System.Windows.Forms.TextBox
         Me.Label12 = New System.Windows.Forms.Label
         Me.txtRobot = New System.Windows.Forms.TextBox
-        Me.txtReport = New System.Windows.Forms.TextBox
+        Me.txtReport = New ReportTextBox
         Me.ProgressBar1 = New System.Windows.Forms.ProgressBar
         Me.btnStart = New System.Windows.Forms.Button
         Me.btnCancel = New System.Windows.Forms.Button

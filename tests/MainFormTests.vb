@@ -1,34 +1,6 @@
-' Tests of the main window, through the form as the program opens it, on a desktop folder that
-' each test makes.
+' Tests of the main window's folder tree, document list, context menu and help icon.
 Public Class MainFormTests
-    Implements IDisposable
-
-    Private ReadOnly mDesktop As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private ReadOnly mForm As KgHTMLWordMain
-
-    Public Sub New()
-        Directory.CreateDirectory(mDesktop)
-        ' Mono takes the desktop folder from XDG_DESKTOP_DIR before $HOME/Desktop.
-        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", mDesktop)
-        mForm = New KgHTMLWordMain
-        mForm.Show()
-        Application.DoEvents()
-    End Sub
-
-    ' Expands the desktop root and selects its child folder named Name, as a click does.
-    Private Function SelectFolder(ByVal Name As String) As TreeNode
-        Dim desktop As TreeNode = mForm.DirectoryTreeView1.Nodes(mForm.DirectoryTreeView1.Nodes.Count - 1)
-        desktop.Expand()
-        For Each node As TreeNode In desktop.Nodes
-            If node.Text = Name Then mForm.DirectoryTreeView1.SelectedNode = node
-        Next
-        Return mForm.DirectoryTreeView1.SelectedNode
-    End Function
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        mForm.Dispose()
-        Directory.Delete(mDesktop, True)
-    End Sub
+    Inherits FormTestBase
 
     <Fact>
     Public Sub StartOpensTheMainWindowWithItsControls()
@@ -49,7 +21,6 @@ Public Class MainFormTests
         File.WriteAllText(Path.Combine(folder, "a.doc"), "")
         File.WriteAllText(Path.Combine(folder, "b.docx"), "")
         File.WriteAllText(Path.Combine(folder, "c.txt"), "")
-        mForm.DirectoryTreeView1.FillDirectoryTree()
 
         SelectFolder("docs")
 
@@ -62,7 +33,6 @@ Public Class MainFormTests
     <Fact>
     Public Sub RefreshShowsASubfolderMadeAfterTheTreeWasLoaded()
         Directory.CreateDirectory(Path.Combine(mDesktop, "docs"))
-        mForm.DirectoryTreeView1.FillDirectoryTree()
         Dim docs As TreeNode = SelectFolder("docs")
         Assert.Equal(0, docs.Nodes.Count)
         Directory.CreateDirectory(Path.Combine(mDesktop, "docs", "new"))
@@ -75,7 +45,6 @@ Public Class MainFormTests
     <Fact>
     Public Sub ReloadRebuildsTheTreeAndKeepsTheSelectedFolder()
         Directory.CreateDirectory(Path.Combine(mDesktop, "docs"))
-        mForm.DirectoryTreeView1.FillDirectoryTree()
         Dim before As TreeNode = SelectFolder("docs")
 
         mForm.mnuReload.PerformClick()
@@ -96,12 +65,7 @@ Public Class MainFormTests
 
         GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(mForm.HelpIcon1, {EventArgs.Empty})
 
-        Dim waited As Integer = 0
-        While Not File.Exists(Path.Combine(mDesktop, "opened")) AndAlso waited < 100
-            Threading.Thread.Sleep(50)
-            waited += 1
-        End While
-        Assert.True(File.Exists(Path.Combine(mDesktop, "opened")))
+        WaitFor(Function() File.Exists(Path.Combine(mDesktop, "opened")))
     End Sub
 
 End Class
