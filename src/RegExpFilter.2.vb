@@ -194,7 +194,7 @@ Partial Friend Class RegExpFilter
             .Pattern = "(horiz|vert)-align:[^<>;'\}]*;(?=[^<>\}]*(>|\}))"
             If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "")
 
-            .Pattern = "table-border-color-(dark|lignt):[^<>;'\}]*;(?=[^<>\}]*(>|\}))"
+            .Pattern = "table-border-color-(dark|light):[^<>;'\}]*;(?=[^<>\}]*(>|\}))"
             If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "")
 
             .Pattern = "language:[^<>;'\}]*;(?=[^<>\}]*(>|\}))"

@@ -30,7 +30,7 @@ Partial Friend Class RegExpFilter
             RE.Pattern = "<(applet|frameset|script|frame|input|object|iframe|textarea|embed|pre|select)[^>]*>(.*?</\1>)?\s*"
             html = RE.Replace(html, "")
             'formの内部は残す
-            RE.Pattern = "<form>\s*[^>]*>(.*?)</form\s*>\s*"
+            RE.Pattern = "<form\s*[^>]*>(.*?)</form\s*>\s*"
             html = RE.Replace(html, "$1")
         End If
         If Links = True Then 'aの内部を消去
