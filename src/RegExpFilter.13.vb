@@ -184,14 +184,17 @@ Partial Friend Class RegExpFilter
         Dim BStr As String = ReadTextFromHtml(FilePath)
         Dim iBuf As Integer
         Dim MetaBuf As New System.Text.StringBuilder("<head>")
+        ' The texts go between double quotes, so the characters that would end the value or the
+        ' tag are written as references.
+        Dim HtmlText = Function(Text As String) Text.Replace("&", "&amp;").Replace("""", "&quot;").Replace("<", "&lt;").Replace(">", "&gt;")
 
         If CharsetUTF Then _
             MetaBuf.Append(vbCrLf & "<meta http-equiv=""Content-Type"" content=""text/html; charset=UTF-8"">")
-        If Auther <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Author"" content=""" & Auther & """>")
-        If Keywords <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Keywords"" content=""" & Keywords & """>")
-        If Description <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Description"" content=""" & Description & """>")
-        If Refreshing <> "" Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Refresh"" content=""" & Refreshing & """>")
-        If Robot <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""robots"" content=""" & Robot & """>")
+        If Auther <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Author"" content=""" & HtmlText(Auther) & """>")
+        If Keywords <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Keywords"" content=""" & HtmlText(Keywords) & """>")
+        If Description <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Description"" content=""" & HtmlText(Description) & """>")
+        If Refreshing <> "" Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Refresh"" content=""" & HtmlText(Refreshing) & """>")
+        If Robot <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""robots"" content=""" & HtmlText(Robot) & """>")
         If noChache = True Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Pragma"" content=""no-cache"">")
         If noImgbar = True Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""imagetoolbar"" content=""no"">")
         RE.IgnoreCase = True

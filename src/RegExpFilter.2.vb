@@ -100,7 +100,7 @@ Partial Friend Class RegExpFilter
                             ' The pattern is still the padding one and Global is off, so only the
                             ' first padding declaration in the rule is rewritten.
                             ls_Mats = Me.RE.Replace(lo_Match.Value, ls_NewBorderStr)
-                            .Pattern = lo_Match.Value
+                            .Pattern = System.Text.RegularExpressions.Regex.Escape(lo_Match.Value)
                             ls_Input = .Replace(ls_Input, ls_Mats)
 
                         Catch
@@ -227,11 +227,11 @@ Partial Friend Class RegExpFilter
                 If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "$1$3")
             Else
                 ' The a-u and w-z ranges skip the v: prefix, so VML elements and attributes
-                ' survive when allowed.
+                ' survive when allowed, and so does the xmlns:v declaration.
                 .Pattern = "</?[a-uw-z]+:[^>]*>"
                 If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "")
 
-                .Pattern = "(<[^>]*\s)[a-z]+:[a-uw-z]+=(""[^""]*""|'[^']*')(\s|>)"
+                .Pattern = "(<[^>]*\s)[a-uw-z]+:[a-uw-z]+=(""[^""]*""|'[^']*')(\s|>)"
                 If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "$1$3")
             End If
 

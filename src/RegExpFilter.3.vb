@@ -135,9 +135,9 @@ Partial Friend Class RegExpFilter
             RE.Pattern = "<html[^<>]*>.*?</head>"
             Matches = RE.Execute(html)
             ' With no <html ...>...</head> block, the file is left unwritten and 1 is still
-            ' returned.
+            ' returned. Text before it, such as a doctype, stays in front of the head part.
             If Matches.Count = 0 Then Return 1
-            pre_char_a = Matches.Item(0).Value
+            pre_char_a = html.Substring(0, Matches.Item(0).FirstIndex + Matches.Item(0).Value.Length)
             pre_char_b = html.Substring(pre_char_a.Length)   ' <HEAD> ～ </HEAD> 以降
 
             '<HEAD>内 a:link と a:visited の虚偽装飾を消す
@@ -183,8 +183,8 @@ Partial Friend Class RegExpFilter
 
             'href-hoge が定義されていても使用していない場合は定義削除
             RE.Global = True
-            ' Takes the word right before "{", e.g. "abc" from "p.abc {...}", and drops the rule
-            ' when that word appears nowhere in the body part.
+            ' Takes the word right before "{", e.g. "hover" from "a:hover {...}", and drops the
+            ' whole rule, selector included, when that word appears nowhere in the body part.
             RE.Pattern = "([0-9a-z]+)\s*\{[^\}]*\}"
             Matches = RE.Execute(pre_char_a) ' <HEAD>内をhref-hoge {の書式で捜す
             class_max = Matches.Count
@@ -199,7 +199,7 @@ Partial Friend Class RegExpFilter
                 If RE.Test(pre_char_b) = False Then
 
                     '<HEAD>内の該当クラス定義を削除
-                    RE.Pattern = match_class(i) + "\s*\{[^\}]*\}\s*"
+                    RE.Pattern = "([0-9a-z][-_.:#0-9a-z]*)?" + match_class(i) + "\s*\{[^\}]*\}\s*"
                     pre_char_a = RE.Replace(pre_char_a, "")
 
                 End If

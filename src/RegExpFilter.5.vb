@@ -146,9 +146,10 @@ Friend Partial Class RegExpFilter
                     For j = 0 To resultWidth.Length - 1
                         totalWidth += resultWidth(j)
                     Next
-                    ' Cell widths are scaled to the table's width= value, or else to snwCol. For
-                    ' example, table width=600 with cells 100 and 200 gives a factor of 2 and
-                    ' columns 200 and 400. Each product is rounded back to Integer.
+                    ' Cell widths are scaled to the table's width= value, or else to snwCol when the
+                    ' first row gave widths. For example, table width=600 with cells 100 and 200
+                    ' gives a factor of 2 and columns 200 and 400. Each product is rounded back to
+                    ' Integer.
                     If WidthPercent <> "" Then
                         If CInt(WidthPercent) <> totalWidth Then
                             intPercent = CInt(WidthPercent) / totalWidth
@@ -156,7 +157,7 @@ Friend Partial Class RegExpFilter
                                 resultWidth(j) = resultWidth(j) * intPercent
                             Next
                         End If
-                    ElseIf snwCol <> totalWidth Then
+                    ElseIf snwCol <> 0 And snwCol <> totalWidth Then
                         intPercent = snwCol / totalWidth
                         For j = 0 To resultWidth.Length - 1
                             resultWidth(j) = resultWidth(j) * intPercent
@@ -168,7 +169,7 @@ Friend Partial Class RegExpFilter
                         If width_(j) = "" Then
                             width__(i) &= "<col width=" & resultWidth(j) & ">"
                         Else
-                            width__(i) &= "<col width=" & resultWidth(j) & " style='" & width_(j) & "'>"
+                            width__(i) &= "<col width=" & resultWidth(j) & " style='width:" & width_(j) & "'>"
                         End If
                         width0 += resultWidth(j)
                     Next

@@ -249,7 +249,7 @@ Partial Friend Class RegExpFilter
                             OutTmp(i) = OutTmp(i) + "<col"
                         End If
                         If ColumnWidthTmp(r) <> "" Then
-                            OutTmp(i) = OutTmp(i) + " style='" + ColumnWidthTmp(r) + "'"
+                            OutTmp(i) = OutTmp(i) + " style='width:" + ColumnWidthTmp(r) + "'"
 
                         End If
                         OutTmp(i) = OutTmp(i) + ">"

@@ -22,15 +22,16 @@ Partial Friend Class RegExpFilter
                     ' '>'.
                     RE.Pattern = "(letter-spacing:\s*)([\.0-9]+)(?=[^<>]*>)"
                     MatchRE = RE.Execute(Html)
-                    ' Global is off so each Replace changes only the first remaining occurrence,
-                    ' so each match is doubled once, in document order; e.g. "letter-spacing: 1.5"
-                    ' becomes "letter-spacing: 3".
+                    ' Each match is put back at its own place, from the last to the first so that
+                    ' earlier places stay valid, so each is doubled once; e.g.
+                    ' "letter-spacing: 1.5" becomes "letter-spacing: 3". Global is off for the
+                    ' rule below.
                     RE.Global = False
-                    For I = 1 To MatchRE.Count
+                    For I = MatchRE.Count To 1 Step -1
                         ' With Option Strict Off the captured text is converted to Single here.
                         LetterSpacing = MatchRE.Item(I - 1).SubMatches(1)
-                        RE.Pattern = MatchRE.Item(I - 1).Value
-                        Html = RE.Replace(Html, MatchRE.Item(I - 1).SubMatches(0) & LetterSpacing * 2)
+                        Html = ReplaceText(Html, MatchRE.Item(I - 1).SubMatches(0) & LetterSpacing * 2, _
+                                           MatchRE.Item(I - 1).FirstIndex + 1, Len(MatchRE.Item(I - 1).Value))
                     Next
                     RE.Pattern = "(p,\s+li,\s+div\s+\{[^\{\}<>]*)"
                     MatchRE = RE.Execute(Html)

@@ -20,8 +20,7 @@ Partial Friend Class RegExpFilter
         ImgName = ImgName.Replace(" ", "%20")
 
         Dim EscaptImgName As String
-        EscaptImgName = ImgName.Replace("(", "\(")
-        EscaptImgName = EscaptImgName.Replace(")", "\)")
+        EscaptImgName = System.Text.RegularExpressions.Regex.Escape(ImgName)
 
         RE.Pattern = "\\(?=[^<>]*>)"
         If RE.Test(Str) Then
@@ -120,7 +119,8 @@ Partial Friend Class RegExpFilter
             ImgPath = MatchObj.SubMatches(1)
             FileName = Microsoft.VisualBasic.Right(ImgPath, ImgPath.Length - InStrRev(ImgPath, "/", , vbBinaryCompare))
 
-            If ImgPath <> (ImgDirName & "/" & FileName) Then
+            ' A picture on the web is left where it is.
+            If ImgPath <> (ImgDirName & "/" & FileName) And Not LCase(ImgPath) Like "http*://*" Then
 
                 If Microsoft.VisualBasic.Left(ImgPath, 8) = "file:///" Then
                     MediaPath = Microsoft.VisualBasic.Right(ImgPath, ImgPath.Length - 8)
@@ -156,7 +156,7 @@ Partial Friend Class RegExpFilter
 
         If MediaFileMove Then
 
-            RE.Pattern = "(src|background)=""[^<>]*(/[^/<>]*)""(?=[^<>]*>)"
+            RE.Pattern = "(src|background)=""(?!https?://)[^<>]*(/[^/<>]*)""(?=[^<>]*>)"
             Str = RE.Replace(Str, "$1=""" & ImgDirName & "$2""")
 
         End If
@@ -243,7 +243,7 @@ Partial Friend Class RegExpFilter
 		RE.Global = True
 		RE.IgnoreCase = True
 
-		strHtml = strHtml.Replace(vbCrLf, "")
+		strHtml = strHtml.Replace(vbCrLf, " ")
 
 
 		Do

@@ -70,21 +70,23 @@ Partial Friend Class RegExpFilter
         Try
             ' Truncate needs an existing file. A missing or in-use file (FileShare.None) throws an
             ' IOException and returns -1.
-            Dim WriteFile As New FileStream(PathName, FileMode.Truncate, FileAccess.Write, FileShare.None)
-            ' Characters outside the system code page are not kept.
-            Dim HtmlWriter As New StreamWriter(WriteFile, System.Text.Encoding.Default)
+            ' Using closes the file also when the write throws, e.g. on a full disk.
+            Using WriteFile As New FileStream(PathName, FileMode.Truncate, FileAccess.Write, FileShare.None)
+                ' Characters outside the system code page are not kept.
+                Dim HtmlWriter As New StreamWriter(WriteFile, System.Text.Encoding.Default)
 
-            'UTF8→SJISに変換に書き込み
-            HtmlWriter.Write(WriteString)
+                'UTF8→SJISに変換に書き込み
+                HtmlWriter.Write(WriteString)
 
-            '書き込み
-            HtmlWriter.Flush()
+                '書き込み
+                HtmlWriter.Flush()
 
-            'アクセスのみを終了
-            HtmlWriter.Close()
+                'アクセスのみを終了
+                HtmlWriter.Close()
 
-            '書き込み自体を終了
-            WriteFile.Close()
+                '書き込み自体を終了
+                WriteFile.Close()
+            End Using
 
             Return 1
 
@@ -108,24 +110,26 @@ Partial Friend Class RegExpFilter
     Public Function WriteInUTF8(ByVal PathName As String) As Integer
 
         ' Read before opening with Truncate, which empties the file. A failed read or a non-.htm
-        ' path gives "", so the file is still overwritten without its text.
+        ' path gives "", and the file is then left as it is.
         Dim WriteString As String = ReadTextFromHtml(PathName)
+        If WriteString = "" Then Return 0
 
         Try
 
-            Dim WriteFile As New FileStream(PathName, FileMode.Truncate, FileAccess.Write, FileShare.None)
-            Dim HtmlWriter As New StreamWriter(WriteFile, System.Text.Encoding.UTF8)
+            Using WriteFile As New FileStream(PathName, FileMode.Truncate, FileAccess.Write, FileShare.None)
+                Dim HtmlWriter As New StreamWriter(WriteFile, System.Text.Encoding.UTF8)
 
-            HtmlWriter.Write(WriteString)
+                HtmlWriter.Write(WriteString)
 
-            '書き込み
-            HtmlWriter.Flush()
+                '書き込み
+                HtmlWriter.Flush()
 
-            'アクセスのみを終了
-            HtmlWriter.Close()
+                'アクセスのみを終了
+                HtmlWriter.Close()
 
-            '書き込み自体を終了
-            WriteFile.Close()
+                '書き込み自体を終了
+                WriteFile.Close()
+            End Using
 
             Return 1
 

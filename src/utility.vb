@@ -305,8 +305,9 @@ Public Class DirectoryTreeView
                 '   閉じている場合は現在の登録ノードをクリア
                 '
                 node.Nodes.Clear()
-                ' A collapsed node reloads one level only.
+                ' A collapsed node reloads one level only; the next expand loads the level below.
                 AddDirectories(node)
+                CType(node, DirectoryNode).SubDirectoriesAdded = False
             End If
         Else
             '
@@ -316,6 +317,7 @@ Public Class DirectoryTreeView
             node.Nodes.Clear()
             ' Rebuilding also picks up a folder that has just gained subfolders.
             AddDirectories(node)
+            CType(node, DirectoryNode).SubDirectoriesAdded = False
         End If
 
     End Sub

@@ -96,6 +96,18 @@ Public Class FilterTests
         Assert.Contains("a:link {color:blue}a:visited {color:purple}--></style>", html)
     End Sub
 
+    <Fact>
+    Public Sub CssFilterKeepsTheTextBeforeTheHtmlTag()
+        Dim page() As String = {"<!DOCTYPE html>", "<html><head><style><!-- p.used {color:red} --></style></head><body><p class=used>a</p></body></html>"}
+        Assert.Equal(Join(page, vbCrLf), Run(Sub(f) mFilter.CssFilter(f), page))
+    End Sub
+
+    <Fact>
+    Public Sub CssFilterDropsAnUnusedPseudoClassRuleWithItsSelector()
+        Assert.Equal("<html><head><style><!-- p {margin:0} --></style></head><body><p>a</p></body></html>",
+                     Run(Sub(f) mFilter.CssFilter(f), "<html><head><style><!-- a:hover {color:red} p {margin:0} --></style></head><body><p>a</p></body></html>"))
+    End Sub
+
     '---------------- ColGroupingInner and ColGroupingOuter
 
     <Fact>
@@ -106,10 +118,24 @@ Public Class FilterTests
     End Sub
 
     <Fact>
+    Public Sub ColGroupingInnerTakesTheWidthsOfALaterRowWhenTheFirstRowHasNone()
+        Dim html As String = Run(Sub(f) mFilter.ColGroupingInner(f),
+            "<body><table><tr><td colspan=2>h</td></tr><tr><td width=100>a</td><td width=200>b</td></tr></table></body>")
+        Assert.Equal("<body><table width=300><colgroup><col width=100><col width=200></colgroup><tr><td colspan=2>h</td></tr><tr><td >a</td><td >b</td></tr></table></body>", html)
+    End Sub
+
+    <Fact>
     Public Sub ColGroupingOuterGivesATableWithCellWidthsAColgroupAndLeavesANestedTableInPlace()
         Dim html As String = Run(Sub(f) mFilter.ColGroupingOuter(f),
             "<body><table width=600><tr><td width=100><table><tr><td width=5>x</td></tr></table></td><td width=200>b</td></tr></table></body>")
         Assert.Equal("<body><table width=602 ><colgroup><col width=200><col width=400></colgroup><tr><td ><table><tr><td width=5>x</td></tr></table></td><td >b</td></tr></table></body>", html)
+    End Sub
+
+    <Fact>
+    Public Sub ColGroupingOuterMovesAPointWidthOntoTheColAsAWidth()
+        Dim html As String = Run(Sub(f) mFilter.ColGroupingOuter(f),
+            "<body><table width=600><tr><td width=100 style='width:75pt'>a</td><td width=200>b</td></tr></table></body>")
+        Assert.Contains("<colgroup><col width=200 style='width:75pt'><col width=400></colgroup>", html)
     End Sub
 
     <Fact>
@@ -192,6 +218,13 @@ Public Class FilterTests
     End Sub
 
     <Fact>
+    Public Sub OrganizeTagsDoublesEachLetterSpacingOnce()
+        Dim html As String = Run(Sub(f) mFilter.OrganizeTags(f, False), "<body><p style='letter-spacing:1pt'>a</p><p style='letter-spacing:2pt'>b</p></body>")
+        Assert.Contains("<p style='letter-spacing:2pt'>a</p>", html)
+        Assert.Contains("<p style='letter-spacing:4pt'>b</p>", html)
+    End Sub
+
+    <Fact>
     Public Sub OrganizeTagsWithWebSpacingKeepsLetterSpacing()
         Dim html As String = Run(Sub(f) mFilter.OrganizeTags(f, True), mSpacedPage)
         Assert.Contains("<p style='letter-spacing:1.5pt'>t</p>", html)
@@ -251,6 +284,12 @@ Public Class FilterTests
     End Sub
 
     <Fact>
+    Public Sub ChangeImgSrcTakesADocumentNameWithPatternCharacters()
+        Assert.Equal("<img src=""images/a+b[1]image001.png"">",
+                     Run(Sub(f) mFilter.ChangeImgSrc(f, "images", "a+b[1]"), "<img src=""a+b[1].files/image001.png"">"))
+    End Sub
+
+    <Fact>
     Public Sub MoveLinkedPictureCopiesALinkedPictureIntoThePicturesFolder()
         Dim pictures As String = Directory.CreateDirectory(Path.Combine(mFolder, "images")).FullName
         Directory.CreateDirectory(Path.Combine(mFolder, "pics"))
@@ -274,6 +313,19 @@ Public Class FilterTests
     End Sub
 
     <Fact>
+    Public Sub MoveLinkedPictureLeavesAPictureOnTheWeb()
+        Dim pictures As String = Directory.CreateDirectory(Path.Combine(mFolder, "images")).FullName
+        Directory.CreateDirectory(Path.Combine(mFolder, "pics"))
+        File.WriteAllText(Path.Combine(mFolder, "pics", "a.png"), "png")
+        Dim result As Integer
+
+        Dim html As String = Run(Sub(f) result = mFilter.MoveLinkedPicture(f, "images", pictures), "<img src=""pics/a.png""><img src=""http://example.com/b.png"">")
+
+        Assert.Equal(1, result)
+        Assert.Equal("<img src=""images/a.png""><img src=""http://example.com/b.png"">", html)
+    End Sub
+
+    <Fact>
     Public Sub WriteInUtf8WritesTheTextWithAByteOrderMark()
         File.WriteAllText(mFile, "<p>日本語</p>", Text.Encoding.Default)
 
@@ -282,6 +334,14 @@ Public Class FilterTests
         Dim bytes As Byte() = File.ReadAllBytes(mFile)
         Assert.Equal({239, 187, 191}, bytes.Take(3).Select(Function(b) CInt(b)))
         Assert.Equal("<p>日本語</p>", Text.Encoding.UTF8.GetString(bytes, 3, bytes.Length - 3))
+    End Sub
+
+    <Fact>
+    Public Sub WriteInUtf8LeavesAFileItCannotRead()
+        Dim other As String = Path.Combine(mFolder, "doc.HTM")
+        File.WriteAllText(other, "<p>a</p>")
+        Assert.Equal(0, mFilter.WriteInUTF8(other))
+        Assert.Equal("<p>a</p>", File.ReadAllText(other))
     End Sub
 
     <Fact>

@@ -43,6 +43,20 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub RefreshOfACollapsedFolderLoadsTheNextLevelOnExpand()
+        Directory.CreateDirectory(Path.Combine(mDesktop, "docs", "a"))
+        Dim docs As TreeNode = SelectFolder("docs")
+        docs.Expand()
+        docs.Collapse()
+        Directory.CreateDirectory(Path.Combine(mDesktop, "docs", "a", "c"))
+
+        mForm.mnuRefresh.PerformClick()
+        docs.Expand()
+
+        Assert.Equal("c", docs.Nodes(0).Nodes(0).Text)
+    End Sub
+
+    <Fact>
     Public Sub ReloadRebuildsTheTreeAndKeepsTheSelectedFolder()
         Directory.CreateDirectory(Path.Combine(mDesktop, "docs"))
         Dim before As TreeNode = SelectFolder("docs")
