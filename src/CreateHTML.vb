@@ -338,7 +338,7 @@ Public Class CreateHTML
 
                         ' Every filter from here on rewrites strOutNamewk in place, so their order
                         ' matters. Later filters see the output of earlier ones.
-                        intResult = clsRegExpFilter.MyFilter(strOutNamewk, mrefForm.optAllowVML.Checked)
+                        intResult = clsRegExpFilter.MsoFilter(strOutNamewk, mrefForm.optAllowVML.Checked)
 
                         PrintStatus("スタイルシートの最適化を実行しています")
                         RaiseEvent StepJob(35)

@@ -18,11 +18,11 @@ Public Class FilterTests
         Directory.Delete(mFolder, True)
     End Sub
 
-    '---------------- MyFilter
+    '---------------- MsoFilter
 
     <Fact>
     Public Sub MyFilterWithoutVmlRemovesWordMarkup()
-        Dim html As String = Run(Sub(f) mFilter.MyFilter(f, False),
+        Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, False),
             "<html xmlns:v=""urn:schemas-microsoft-com:vml"" xmlns:o=""urn:schemas-microsoft-com:office:office"">",
             "<head><xml><o:DocumentProperties>x</o:DocumentProperties></xml>",
             "<style>v\:* {behavior:url(#default#VML);} o\:* {behavior:url(#default#VML);} .shape {behavior:url(#default#VML);}",
@@ -38,7 +38,7 @@ Public Class FilterTests
 
     <Fact>
     Public Sub MyFilterWithVmlKeepsTheVmlNamespaceAndElements()
-        Dim html As String = Run(Sub(f) mFilter.MyFilter(f, True),
+        Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, True),
             "<html xmlns:o=""urn:schemas-microsoft-com:office:office"">",
             "<head><style>v\:* {behavior:url(#default#VML);} o\:* {behavior:url(#default#VML);}</style></head>",
             "<body><v:shape id=s1 style='width:10pt'><v:fill/></v:shape><o:p></o:p></body></html>")
@@ -50,7 +50,7 @@ Public Class FilterTests
 
     <Fact>
     Public Sub MyFilterRecomputesThePaddingOfANamedPageWithABorder()
-        Dim html As String = Run(Sub(f) mFilter.MyFilter(f, False),
+        Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, False),
             "<html><head><style>@page Section1",
             "	{size:595.3pt 841.9pt;",
             "	margin:72.0pt 90.0pt 72.0pt 90.0pt;",

@@ -7,7 +7,7 @@ Partial Friend Class RegExpFilter
     ''' Returns 1 once the cleaned text is written. An empty or unreadable file returns 0 and
     ''' nothing is written. Throws IOException if the user cancels a failed save.
     ''' </summary>
-    Function MyFilter(ByVal FilePath As String, ByVal AllowVML As Boolean) As Long
+    Function MsoFilter(ByVal FilePath As String, ByVal AllowVML As Boolean) As Long
         Dim lo_Match As VBScript_RegExp_55.Match
         Dim lo_Mats As VBScript_RegExp_55.MatchCollection
         Dim li_Rtn As Integer
