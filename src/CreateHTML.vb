@@ -33,7 +33,7 @@ Public Class CreateHTML
         Dim objShape As FileInfo
         Dim intResult As Integer
         Dim i As Integer
-        Dim blnOprSucsess As Boolean
+        Dim blnOprSuccess As Boolean
         Dim strOutNamewk As String
         Dim strErrMsg As String
         Dim nowDate As Date
@@ -120,8 +120,8 @@ Public Class CreateHTML
                     ' reaches the outer handler as a cancellation.
                     Try
                         ' The flag is set just before the test, so FirstPageOnly always runs.
-                        blnOprSucsess = True
-                        If blnOprSucsess Then
+                        blnOprSuccess = True
+                        If blnOprSuccess Then
                             intResult = objAddInContext.FirstPageOnly
                         End If
 
@@ -299,9 +299,9 @@ Public Class CreateHTML
 
                         ' The result is kept for OrganizeTags further down.
                         If objAddInContext.dIsWebSpacingMode = 0 Then
-                            blnOprSucsess = False
+                            blnOprSuccess = False
                         Else
-                            blnOprSucsess = True
+                            blnOprSuccess = True
 
                         End If
 
@@ -398,7 +398,7 @@ Public Class CreateHTML
 
                         RaiseEvent StepJob(40)
                         'タグの最適化
-                        intResult = clsRegExpFilter.OrganizeTags(strOutNamewk, blnOprSucsess)
+                        intResult = clsRegExpFilter.OrganizeTags(strOutNamewk, blnOprSuccess)
                         If intResult = 0 Then
                             strErrMsg &= "　[×]タグの最適化に失敗しました" & vbCrLf
                         End If
@@ -419,7 +419,7 @@ Public Class CreateHTML
 
                         RaiseEvent StepJob(43)
                         '**8)文字コードとメタキーワードを設定**
-                        intResult = clsRegExpFilter.InsertMETA(mrefForm.CheckBoxChrCode.Checked, mrefForm.txtAuthor.Text, mrefForm.txtKeywords.Text, mrefForm.txtDescription.Text, mrefForm.txtRefresh.Text, mrefForm.txtRobot.Text, mrefForm.optChache.Checked, mrefForm.optHideToolBar.Checked, strOutNamewk)
+                        intResult = clsRegExpFilter.InsertMETA(mrefForm.CheckBoxChrCode.Checked, mrefForm.txtAuthor.Text, mrefForm.txtKeywords.Text, mrefForm.txtDescription.Text, mrefForm.txtRefresh.Text, mrefForm.txtRobot.Text, mrefForm.optCache.Checked, mrefForm.optHideToolBar.Checked, strOutNamewk)
                         '******以上がHTMLファイルの処理******
 
                         PrintStatus("不要なファイルを削除しています")
@@ -519,7 +519,7 @@ Public Class CreateHTML
                         RaiseEvent StepJob(0)
                     End Try
                 Else
-                    blnOprSucsess = True
+                    blnOprSuccess = True
                     RaiseEvent Progress(i + 1, 4)
                     RaiseEvent StepJob(0)
                 End If

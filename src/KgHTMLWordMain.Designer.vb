@@ -55,7 +55,7 @@ Partial Class KgHTMLWordMain
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents nudBottomMargin As System.Windows.Forms.NumericUpDown
     Friend WithEvents CheckBoxChrCode As System.Windows.Forms.CheckBox
-    Friend WithEvents optChache As System.Windows.Forms.CheckBox
+    Friend WithEvents optCache As System.Windows.Forms.CheckBox
     Friend WithEvents optHideToolBar As System.Windows.Forms.CheckBox
     Friend WithEvents rdbHTM As System.Windows.Forms.RadioButton
     Friend WithEvents rdbHTML As System.Windows.Forms.RadioButton
@@ -115,7 +115,7 @@ Partial Class KgHTMLWordMain
         Me.Label7 = New System.Windows.Forms.Label
         Me.nudBottomMargin = New System.Windows.Forms.NumericUpDown
         Me.CheckBoxChrCode = New System.Windows.Forms.CheckBox
-        Me.optChache = New System.Windows.Forms.CheckBox
+        Me.optCache = New System.Windows.Forms.CheckBox
         Me.optHideToolBar = New System.Windows.Forms.CheckBox
         Me.rdbHTM = New System.Windows.Forms.RadioButton
         Me.rdbHTML = New System.Windows.Forms.RadioButton
@@ -441,13 +441,13 @@ Partial Class KgHTMLWordMain
         Me.CheckBoxChrCode.TabIndex = 33
         Me.CheckBoxChrCode.Text = "UTF-8で出力する"
         '
-        'optChache
+        'optCache
         '
-        Me.optChache.Location = New System.Drawing.Point(700, 174)
-        Me.optChache.Name = "optChache"
-        Me.optChache.Size = New System.Drawing.Size(190, 20)
-        Me.optChache.TabIndex = 34
-        Me.optChache.Text = "キャッシュさせない"
+        Me.optCache.Location = New System.Drawing.Point(700, 174)
+        Me.optCache.Name = "optCache"
+        Me.optCache.Size = New System.Drawing.Size(190, 20)
+        Me.optCache.TabIndex = 34
+        Me.optCache.Text = "キャッシュさせない"
         '
         'optHideToolBar
         '
@@ -623,7 +623,7 @@ Partial Class KgHTMLWordMain
         'KgHTMLWordMain
         '
         Me.ClientSize = New System.Drawing.Size(900, 616)
-        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.StatusBar1, Me.btnCancel, Me.btnStart, Me.ProgressBar1, Me.txtReport, Me.txtRobot, Me.Label12, Me.txtRefresh, Me.Label11, Me.txtDescription, Me.Label10, Me.txtKeywords, Me.Label9, Me.txtAuthor, Me.Label8, Me.rdbHTML, Me.rdbHTM, Me.optHideToolBar, Me.optChache, Me.CheckBoxChrCode, Me.nudBottomMargin, Me.Label7, Me.nudTopMargin, Me.Label6, Me.nudRightMargin, Me.Label5, Me.nudLeftMargin, Me.Label4, Me.OptMargin, Me.GBAlignment, Me.OptPageWidth, Me.CheckBoxDeleteLinks, Me.HelpIcon1, Me.CheckBoxDeleteTags, Me.optMoveLinkedPicture, Me.optAllowVML, Me.nudMaxWidth, Me.OptMaxWidth, Me.CheckBoxSumikakko, Me.OptInsertBreak, Me.OptAsciiFontToJapaneseFont, Me.optSetTitle, Me.OptPrivateAreaChr, Me.OptHalfToFull, Me.optAllowPNG, Me.nudCorrectWidth, Me.Label3, Me.OptCorrectTable, Me.lblOutDirectory, Me.Label2, Me.CheckedListBox1, Me.Label1, Me.DirectoryTreeView1})
+        Me.Controls.AddRange(New System.Windows.Forms.Control() {Me.StatusBar1, Me.btnCancel, Me.btnStart, Me.ProgressBar1, Me.txtReport, Me.txtRobot, Me.Label12, Me.txtRefresh, Me.Label11, Me.txtDescription, Me.Label10, Me.txtKeywords, Me.Label9, Me.txtAuthor, Me.Label8, Me.rdbHTML, Me.rdbHTM, Me.optHideToolBar, Me.optCache, Me.CheckBoxChrCode, Me.nudBottomMargin, Me.Label7, Me.nudTopMargin, Me.Label6, Me.nudRightMargin, Me.Label5, Me.nudLeftMargin, Me.Label4, Me.OptMargin, Me.GBAlignment, Me.OptPageWidth, Me.CheckBoxDeleteLinks, Me.HelpIcon1, Me.CheckBoxDeleteTags, Me.optMoveLinkedPicture, Me.optAllowVML, Me.nudMaxWidth, Me.OptMaxWidth, Me.CheckBoxSumikakko, Me.OptInsertBreak, Me.OptAsciiFontToJapaneseFont, Me.optSetTitle, Me.OptPrivateAreaChr, Me.OptHalfToFull, Me.optAllowPNG, Me.nudCorrectWidth, Me.Label3, Me.OptCorrectTable, Me.lblOutDirectory, Me.Label2, Me.CheckedListBox1, Me.Label1, Me.DirectoryTreeView1})
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.MaximizeBox = False
         Me.Name = "KgHTMLWordMain"

@@ -122,7 +122,7 @@ Partial Friend Class RegExpFilter
         Dim i, class_max As Integer
         Dim class_str As String
         Dim match_class() As String
-        Dim crass_char_ As String
+        Dim link_char As String
 
         Dim html As String = ReadTextFromHtml(FilePath) 'HTMLファイル読込み
         If html = Nothing Then Exit Function
@@ -144,13 +144,13 @@ Partial Friend Class RegExpFilter
             RE.Global = True : RE.Pattern = "a:link([^\{]*)(\{[^\}]*\})"
             If RE.Test(pre_char_a) = True Then
                 Matches = RE.Execute(pre_char_a)
-                crass_char_ = Matches.Item(0).Value  ' <HEAD>内のa:link定義部分
+                link_char = Matches.Item(0).Value  ' <HEAD>内のa:link定義部分
                 pre_char_a = RE.Replace(pre_char_a, "") ' a:linkの定義部分削除
             End If
             RE.Pattern = "a:visited([^\{]*)(\{[^\}]*\})" ' a:visited の虚偽装飾を消す
             If RE.Test(pre_char_a) = True Then
                 Matches = RE.Execute(pre_char_a)
-                crass_char_ = crass_char_ & Matches.Item(0).Value ' <HEAD>内のa:visited定義部分
+                link_char = link_char & Matches.Item(0).Value ' <HEAD>内のa:visited定義部分
                 pre_char_a = RE.Replace(pre_char_a, "") ' a:visited の定義部分削除
             End If
 
@@ -251,11 +251,11 @@ Partial Friend Class RegExpFilter
             Next i
 
             '削除したa:link,a:visitedの定義が有れば復元
-            If crass_char_ <> Nothing Then
+            If link_char <> Nothing Then
                 ' The saved rules go back just before "--></style>". Without that exact text they
                 ' are not restored.
                 RE.Pattern = "(--></style>)"
-                pre_char_a = RE.Replace(pre_char_a, crass_char_ + "$1")
+                pre_char_a = RE.Replace(pre_char_a, link_char + "$1")
             End If
 
             html = pre_char_a + pre_char_b '<HEAD> ～ </HEAD> と 残りを合体

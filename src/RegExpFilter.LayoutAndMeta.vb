@@ -177,9 +177,9 @@ Partial Friend Class RegExpFilter
         Dim TableWidth As String
     End Structure
 
-    Public Function InsertMETA(ByVal CharsetUTF As Boolean, ByVal Auther As String, _
+    Public Function InsertMETA(ByVal CharsetUTF As Boolean, ByVal Author As String, _
         ByVal Keywords As String, ByVal Description As String, _
-        ByVal Refreshing As String, ByVal Robot As String, ByVal noChache As Boolean, _
+        ByVal Refreshing As String, ByVal Robot As String, ByVal noCache As Boolean, _
         ByVal noImgbar As Boolean, ByVal FilePath As String) As Long
         Dim BStr As String = ReadTextFromHtml(FilePath)
         Dim iBuf As Integer
@@ -190,12 +190,12 @@ Partial Friend Class RegExpFilter
 
         If CharsetUTF Then _
             MetaBuf.Append(vbCrLf & "<meta http-equiv=""Content-Type"" content=""text/html; charset=UTF-8"">")
-        If Auther <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Author"" content=""" & HtmlText(Auther) & """>")
+        If Author <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Author"" content=""" & HtmlText(Author) & """>")
         If Keywords <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Keywords"" content=""" & HtmlText(Keywords) & """>")
         If Description <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""Description"" content=""" & HtmlText(Description) & """>")
         If Refreshing <> "" Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Refresh"" content=""" & HtmlText(Refreshing) & """>")
         If Robot <> "" Then MetaBuf.Append(vbCrLf & "<meta name=""robots"" content=""" & HtmlText(Robot) & """>")
-        If noChache = True Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Pragma"" content=""no-cache"">")
+        If noCache = True Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""Pragma"" content=""no-cache"">")
         If noImgbar = True Then MetaBuf.Append(vbCrLf & "<meta http-equiv=""imagetoolbar"" content=""no"">")
         RE.IgnoreCase = True
 

@@ -19,20 +19,20 @@ Partial Friend Class RegExpFilter
         ImgName = ImgName.Replace("&", "&amp;")
         ImgName = ImgName.Replace(" ", "%20")
 
-        Dim EscaptImgName As String
-        EscaptImgName = System.Text.RegularExpressions.Regex.Escape(ImgName)
+        Dim EscapedImgName As String
+        EscapedImgName = System.Text.RegularExpressions.Regex.Escape(ImgName)
 
         RE.Pattern = "\\(?=[^<>]*>)"
         If RE.Test(Str) Then
             Str = RE.Replace(Str, "/")
         End If
 
-        RE.Pattern = "(src|background)=""" & EscaptImgName & ".files/([^'""<>]*)(""|')(?=[^<>]*>)"
+        RE.Pattern = "(src|background)=""" & EscapedImgName & ".files/([^'""<>]*)(""|')(?=[^<>]*>)"
         If RE.Test(Str) Then
             Str = RE.Replace(Str, "$1=""" & NewSrc & "/" & ImgName & "$2$3")
         End If
 
-        RE.Pattern = "(src|background)=""\./" & EscaptImgName & ".files/([^'""<>]*)(""|')(?=[^<>]*>)"
+        RE.Pattern = "(src|background)=""\./" & EscapedImgName & ".files/([^'""<>]*)(""|')(?=[^<>]*>)"
         If RE.Test(Str) Then
             Str = RE.Replace(Str, "$1=""" & NewSrc & "/" & ImgName & "$2$3")
         End If
