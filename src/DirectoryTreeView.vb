@@ -45,8 +45,7 @@ Public Class DirectoryTreeView
                 If (Not strDirectoryName.Equals(".")) And (Not strDirectoryName.Equals("..")) Then
                     ' Each child stores only its folder name; GetPathFromNode rebuilds the full
                     ' path from its ancestors.
-                    node.Nodes.Add(CType _
-                    (New DirectoryNode(strDirectoryName), System.Windows.Forms.TreeNode))
+                    node.Nodes.Add(New DirectoryNode(strDirectoryName))
 
                 End If
             Next
@@ -486,10 +485,7 @@ Public Class DirectoryNode
 
     Public Property Path() As String
         Get
-            Dim str As String
-            str = Me.PathName
-            '
-            Return str
+            Return Me.PathName
         End Get
         Set(ByVal Value As String)
             ' Changes only the path segment; the displayed Text stays.

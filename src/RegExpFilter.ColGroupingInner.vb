@@ -8,7 +8,7 @@ Friend Partial Class RegExpFilter
         Dim trMatches, tdMatches, m As MatchCollection
         Dim i, j, k, tableCount, DataCol, firstRowWidth, RowNo As Integer
         Dim tableWidth As String
-        Dim tableTag, strTemp, rowHtml, trHtml, tdValue, newTableTag As String
+        Dim tableTag, strTemp, rowHtml, trHtml, newTableTag As String
         Dim styleWidths() As String
         Dim tableHeads(), newTables() As String
         Dim resultWidth() As Integer
@@ -78,8 +78,7 @@ Friend Partial Class RegExpFilter
                         For j = 0 To DataCol - 1
                             m = RE.Execute(tdMatches(j).Value)
                             If m.Count > 0 Then
-                                tdValue = m(0).SubMatches(0)
-                                styleWidths(j) = tdValue
+                                styleWidths(j) = m(0).SubMatches(0)
                             Else
                                 styleWidths(j) = ""
                             End If
@@ -88,8 +87,7 @@ Friend Partial Class RegExpFilter
                             RE.Pattern = "<td\s[^<>]*width=\s*([0-9]+)"
                             m = RE.Execute(tdMatches(j).Value)
                             If m.Count > 0 Then
-                                tdValue = m(0).SubMatches(0)
-                                resultWidth(j) = CLng(tdValue)
+                                resultWidth(j) = CLng(m(0).SubMatches(0))
                                 tateTable = True
                             End If
                         Next
@@ -109,8 +107,7 @@ Friend Partial Class RegExpFilter
                                 For j = 0 To DataCol - 1
                                     m = RE.Execute(tdMatches(j).Value)
                                     If m.Count > 0 Then
-                                        tdValue = m(0).SubMatches(0)
-                                        styleWidths(j) = tdValue
+                                        styleWidths(j) = m(0).SubMatches(0)
                                     Else
                                         styleWidths(j) = ""
                                     End If
@@ -119,8 +116,7 @@ Friend Partial Class RegExpFilter
                                 For j = 0 To DataCol - 1
                                     m = RE.Execute(tdMatches(j).Value)
                                     If m.Count > 0 Then
-                                        tdValue = m(0).SubMatches(0)
-                                        resultWidth(j) = CLng(tdValue)
+                                        resultWidth(j) = CLng(m(0).SubMatches(0))
                                         tateTable = True
                                     End If
                                 Next

@@ -30,7 +30,6 @@ Partial Friend Class RegExpFilter
         Dim OutWidth As String = ""
         Dim FindPos As Integer
         Dim A, i, j, r, C, ret As Integer
-        Dim GetAttributeTmp As String
         Dim ErMessage As Exception
         ' The read is outside the Try, so an error here reaches the caller.
         Dim HtmlStream As String = ReadTextFromHtml(FilePath)
@@ -141,8 +140,7 @@ Partial Friend Class RegExpFilter
                     For C = 0 To ColGroupCount - 1
                         MatchColGroup = RE.Execute(MatchColGroup2(C).Value)
                         If MatchColGroup.Count > 0 Then
-                            GetAttributeTmp = MatchColGroup(0).SubMatches(0)
-                            ColumnWidthTmp(C) = GetAttributeTmp
+                            ColumnWidthTmp(C) = MatchColGroup(0).SubMatches(0)
                         Else
                             ColumnWidthTmp(C) = ""
                         End If
@@ -153,8 +151,7 @@ Partial Friend Class RegExpFilter
                         RE.Pattern = "<td\s[^<>]*width=\s*([0-9]+)"
                         MatchColGroup = RE.Execute(MatchColGroup2(C).Value)
                         If MatchColGroup.Count > 0 Then
-                            GetAttributeTmp = MatchColGroup(0).SubMatches(0)
-                            ColumnWidth(C) = CLng(GetAttributeTmp)
+                            ColumnWidth(C) = CLng(MatchColGroup(0).SubMatches(0))
                         Else
                             ' A cell without a numeric width leaves its entry at 0, which becomes
                             ' a bare "<col", and it also skips the rescaling below.
@@ -180,8 +177,7 @@ Partial Friend Class RegExpFilter
                             For C = 0 To ColGroupCount - 1
                                 MatchColGroup = RE.Execute(MatchColGroup2(C).Value)
                                 If MatchColGroup.Count > 0 Then
-                                    GetAttributeTmp = MatchColGroup(0).SubMatches(0)
-                                    ColumnWidthTmp(C) = GetAttributeTmp
+                                    ColumnWidthTmp(C) = MatchColGroup(0).SubMatches(0)
                                 Else
                                     ColumnWidthTmp(C) = ""
                                 End If
@@ -192,8 +188,7 @@ Partial Friend Class RegExpFilter
                             For C = 0 To ColGroupCount - 1
                                 MatchColGroup = RE.Execute(MatchColGroup2(C).Value)
                                 If MatchColGroup.Count > 0 Then
-                                    GetAttributeTmp = MatchColGroup(0).SubMatches(0)
-                                    ColumnWidth(C) = CLng(GetAttributeTmp)
+                                    ColumnWidth(C) = CLng(MatchColGroup(0).SubMatches(0))
                                 Else
                                     ErrFlg = True
                                 End If

@@ -135,7 +135,6 @@ Partial Friend Class RegExpFilter
     Public Function TextBoxPosition(ByVal FilePath As String) As Integer
         Dim FStr As String = ReadTextFromHtml(FilePath)
         Dim iBuf As Integer
-        Dim pBuf(0) As String
 
         RE.Global = True
         RE.IgnoreCase = True

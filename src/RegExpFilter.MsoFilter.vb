@@ -9,7 +9,6 @@ Partial Friend Class RegExpFilter
     ''' </summary>
     Function MsoFilter(ByVal FilePath As String, ByVal AllowVML As Boolean) As Long
         Dim lo_Match As VBScript_RegExp_55.Match
-        Dim lo_Mats As VBScript_RegExp_55.MatchCollection
         Dim li_Rtn As Integer
 
         Dim ls_Input As String = ReadTextFromHtml(FilePath)

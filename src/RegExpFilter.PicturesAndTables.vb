@@ -181,14 +181,11 @@ Partial Friend Class RegExpFilter
 	Private Function ReplaceText(ByVal strSourceText As String, ByVal strReplaceText As String, ByVal lngStart As Long, ByVal lngLength As Long) As String
 		Dim Header As String
 		Dim Bottom As String
-		Dim Result As String
 
 		Header = VB.Left(strSourceText, CInt(lngStart - 1))
 		Bottom = VB.Right(strSourceText, CInt(Len(strSourceText) - lngStart - lngLength + 1))
 
-		Result = Header & strReplaceText & Bottom
-		
-		ReplaceText = Result
+		ReplaceText = Header & strReplaceText & Bottom
 	End Function
 
 	Public Function GetFonts(ByVal PathName As String) As String
@@ -283,7 +280,7 @@ Partial Friend Class RegExpFilter
             RE.Global = False
             strHtml = RE.Replace(strHtml, "")
 
-            If DirectCast(ResultTables, System.Array) Is Nothing Then
+            If ResultTables Is Nothing Then
                 ReDim ResultTables(0)
             Else
                 ReDim Preserve ResultTables(UBound(ResultTables) + 1)

@@ -41,7 +41,7 @@ Partial Friend Class RegExpFilter
             strAll(20) = "table {layout-grid-mode:none;}"
 
             '以下是对网格类型进行匹配
-            For i = 0 To 20
+            For i = 0 To strAll.Length - 1
                 myStringBuilder.Append(strAll(i))
             Next
             ' Global is off, so the class rules go in before the first </style> only. An optional
