@@ -38,7 +38,7 @@ Public Class CreateHTML
         Dim strErrMsg As String
         Dim nowDate As Date
         Dim strReportLog As String
-        Dim sngIdent As Single
+        Dim sngIndent As Single
         Dim strWidth As String
         Dim objFolderName As DirectoryInfo
         Dim objFuzuiName As DirectoryInfo
@@ -306,12 +306,12 @@ Public Class CreateHTML
                         End If
 
                         RaiseEvent StepJob(31)
-                        ' When unchecked, strWidth and sngIdent keep the previous file's values,
+                        ' When unchecked, strWidth and sngIndent keep the previous file's values,
                         ' or Nothing and 0 on the first file. InsertPadding's last argument tells
                         ' it whether to use them.
                         If mrefForm.OptPageWidth.Checked Then
                             strWidth = objAddInContext.dGetTextWidth
-                            sngIdent = objAddInContext.dGetLeftPaddingPt()
+                            sngIndent = objAddInContext.dGetLeftPaddingPt()
                         End If
 
 
@@ -407,7 +407,7 @@ Public Class CreateHTML
                         RaiseEvent StepJob(41)
 
                         'ドキュメントをリサイズ
-                        intResult = clsRegExpFilter.InsertPadding(strOutNamewk, sngIdent, strWidth, mrefForm.OptPageWidth.Checked)
+                        intResult = clsRegExpFilter.InsertPadding(strOutNamewk, sngIndent, strWidth, mrefForm.OptPageWidth.Checked)
                         If intResult = 0 Then
                             strErrMsg &= "　[×]余白の設定に失敗しました" & vbCrLf
                         End If

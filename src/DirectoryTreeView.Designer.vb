@@ -32,7 +32,7 @@ Partial Class DirectoryTreeView
         Me.ImageList1.ImageStream = CType(resources.GetObject("ImageList1.ImageStream"), System.Windows.Forms.ImageListStreamer)
         Me.ImageList1.TransparentColor = System.Drawing.Color.Transparent
         '
-        'DirectryTreeView
+        'DirectoryTreeView
         '
         Me.HideSelection = False
         Me.ImageIndex = 0

@@ -6,7 +6,7 @@ Partial Friend Class RegExpFilter
     Public Function InsertPadding(ByVal FilePath As String, ByVal PLeft As Single, ByVal PageWidth As String, ByVal IsFixWidth As Boolean) As Integer
         Dim iBuf As Integer
         Dim Width1 As Double
-        Dim dPLeft, dPRight, dPTop, dPBottom As Double
+        Dim dPTop, dPRight, dPBottom, dPLeft As Double
         Dim mCol1, mCol2, mCol3 As VBScript_RegExp_55.MatchCollection
         Dim mcBase As VBScript_RegExp_55.MatchCollection
         Dim Str1 As String
@@ -57,13 +57,13 @@ Partial Friend Class RegExpFilter
                         ' Each margin value is reduced by the padding value in the same
                         ' position and written back in that order. A margin of 72 90 72 90
                         ' with padding 1 4 1 4 gives 71 86 71 86.
-                        dPLeft = Val(mCol3(0).SubMatches(0)) - Val(mCol2(0).SubMatches(0))
-                        dPTop = Val(mCol3(0).SubMatches(1)) - Val(mCol2(0).SubMatches(1))
-                        dPRight = Val(mCol3(0).SubMatches(2)) - Val(mCol2(0).SubMatches(2))
-                        dPBottom = Val(mCol3(0).SubMatches(3)) - Val(mCol2(0).SubMatches(3))
+                        dPTop = Val(mCol3(0).SubMatches(0)) - Val(mCol2(0).SubMatches(0))
+                        dPRight = Val(mCol3(0).SubMatches(1)) - Val(mCol2(0).SubMatches(1))
+                        dPBottom = Val(mCol3(0).SubMatches(2)) - Val(mCol2(0).SubMatches(2))
+                        dPLeft = Val(mCol3(0).SubMatches(3)) - Val(mCol2(0).SubMatches(3))
 
-                        Str1 = "margin: " & dPLeft.ToString & "pt " & dPTop.ToString & _
-                         "pt " & dPRight.ToString & "pt " & dPBottom.ToString & "pt;"
+                        Str1 = "margin: " & dPTop.ToString & "pt " & dPRight.ToString & _
+                         "pt " & dPBottom.ToString & "pt " & dPLeft.ToString & "pt;"
 
                         ' $1 is the rule body and $2 its closing brace, so the declarations go
                         ' at the end. The rule must contain no nested braces or angle

@@ -16,7 +16,7 @@ Partial Friend Class RegExpFilter
 
         Dim lo_Mats1 As VBScript_RegExp_55.MatchCollection
         Dim lo_Mats2 As VBScript_RegExp_55.MatchCollection
-        Dim ld_Left1 As Double, ld_Right1 As Double, ld_Top1 As Double, ld_Bottom1 As Double
+        Dim ld_Top1 As Double, ld_Right1 As Double, ld_Bottom1 As Double, ld_Left1 As Double
         Dim ls_Mats As String
         Dim ls_NewBorderStr As String
 
@@ -89,13 +89,13 @@ Partial Friend Class RegExpFilter
                             lo_Mats1 = .Execute(lo_Match.Value)
                             .Pattern = "padding:\s*([\.0-9]+)pt ([\.0-9]+)pt ([\.0-9]+)pt ([\.0-9]+)pt"
                             lo_Mats2 = .Execute(lo_Match.Value)
-                            ld_Left1 = Val(lo_Mats1(0).SubMatches(0)) - Val(lo_Mats2(0).SubMatches(0))
+                            ld_Top1 = Val(lo_Mats1(0).SubMatches(0)) - Val(lo_Mats2(0).SubMatches(0))
                             ld_Right1 = Val(lo_Mats1(0).SubMatches(1)) - Val(lo_Mats2(0).SubMatches(1))
-                            ld_Top1 = Val(lo_Mats1(0).SubMatches(2)) - Val(lo_Mats2(0).SubMatches(2))
-                            ld_Bottom1 = Val(lo_Mats1(0).SubMatches(3)) - Val(lo_Mats2(0).SubMatches(3))
+                            ld_Bottom1 = Val(lo_Mats1(0).SubMatches(2)) - Val(lo_Mats2(0).SubMatches(2))
+                            ld_Left1 = Val(lo_Mats1(0).SubMatches(3)) - Val(lo_Mats2(0).SubMatches(3))
 
-                            ls_NewBorderStr = "padding:" + ld_Left1.ToString + "pt " + ld_Right1.ToString + "pt " + _
-                                                        ld_Top1.ToString + "pt " + ld_Bottom1.ToString + "pt"
+                            ls_NewBorderStr = "padding:" + ld_Top1.ToString + "pt " + ld_Right1.ToString + "pt " + _
+                                                        ld_Bottom1.ToString + "pt " + ld_Left1.ToString + "pt"
                             ' The pattern is still the padding one and Global is off, so only the
                             ' first padding declaration in the rule is rewritten.
                             ls_Mats = Me.RE.Replace(lo_Match.Value, ls_NewBorderStr)
