@@ -1,5 +1,4 @@
 Imports System.Text.RegularExpressions
-Imports WindowsApplication2.KillTable
 Partial Class RegExpFilter
 
     '------------update:2009-01-06---------------------'
