@@ -84,7 +84,7 @@ Partial Class RegExpFilter
         Dim StartMas As VBScript_RegExp_55.MatchCollection
         Dim EndMas As VBScript_RegExp_55.MatchCollection
 
-        Dim FirstStart As String
+        Dim OuterContent As String
         Dim RegExpString As String
         Dim InnerTable() As String
 
@@ -92,13 +92,13 @@ Partial Class RegExpFilter
         ' table's content without its own tags.
         RE.Pattern = "<table[^<>]*>(.*)</table>"
         MaCollections = RE.Execute(TableString)
-        FirstStart = MaCollections(0).SubMatches(0)
+        OuterContent = MaCollections(0).SubMatches(0)
         Do
             '下面为嵌套table取出。
             RegExpString = "<table[^<>]*>.*?</table>"
             RE.Pattern = RegExpString
             RE.Global = False
-            MaCollections = RE.Execute(FirstStart)
+            MaCollections = RE.Execute(OuterContent)
 
             If MaCollections.Count = 0 Then
                 Exit Do
@@ -117,7 +117,7 @@ Partial Class RegExpFilter
                         RegExpString += ".*?</table>"
                         RE.Pattern = RegExpString
                         RE.Global = False
-                        MaCollections = RE.Execute(FirstStart)
+                        MaCollections = RE.Execute(OuterContent)
                     End If
                 Else
                     Exit Do
@@ -133,7 +133,7 @@ Partial Class RegExpFilter
             RE.Pattern = RegExpString
             RE.Global = False
             '从外部table中删除内部table
-            FirstStart = RE.Replace(FirstStart, "")
+            OuterContent = RE.Replace(OuterContent, "")
         Loop
 
         Return InnerTable

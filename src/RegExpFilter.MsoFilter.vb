@@ -17,8 +17,8 @@ Partial Friend Class RegExpFilter
         Dim lo_Mats1 As VBScript_RegExp_55.MatchCollection
         Dim lo_Mats2 As VBScript_RegExp_55.MatchCollection
         Dim ld_Top1 As Double, ld_Right1 As Double, ld_Bottom1 As Double, ld_Left1 As Double
-        Dim ls_Mats As String
-        Dim ls_NewBorderStr As String
+        Dim ls_NewPage As String
+        Dim ls_NewPadding As String
 
         With Me.RE
             .IgnoreCase = True
@@ -69,12 +69,12 @@ Partial Friend Class RegExpFilter
             If .Test(ls_Input) Then ls_Input = .Replace(ls_Input, "")
 
             .Pattern = "@page\s[0-9a-z]+\s*\{[^<>\{\}]*\}"
-            Dim lo_Top As VBScript_RegExp_55.MatchCollection
-            lo_Top = .Execute(ls_Input)
+            Dim lo_Pages As VBScript_RegExp_55.MatchCollection
+            lo_Pages = .Execute(ls_Input)
             ' All named @page rules are collected above with Global on. From here on, Test,
             ' Execute and Replace act on the first match only.
             .Global = False
-            For Each lo_Match In lo_Top
+            For Each lo_Match In lo_Pages
                 .Pattern = "border"
                 If .Test(lo_Match.Value) Then
                     .Pattern = "mso-page-border-offset-from:\s*text"
@@ -94,13 +94,13 @@ Partial Friend Class RegExpFilter
                             ld_Bottom1 = Val(lo_Mats1(0).SubMatches(2)) - Val(lo_Mats2(0).SubMatches(2))
                             ld_Left1 = Val(lo_Mats1(0).SubMatches(3)) - Val(lo_Mats2(0).SubMatches(3))
 
-                            ls_NewBorderStr = "padding:" + ld_Top1.ToString + "pt " + ld_Right1.ToString + "pt " + _
+                            ls_NewPadding = "padding:" + ld_Top1.ToString + "pt " + ld_Right1.ToString + "pt " + _
                                                         ld_Bottom1.ToString + "pt " + ld_Left1.ToString + "pt"
                             ' The pattern is still the padding one and Global is off, so only the
                             ' first padding declaration in the rule is rewritten.
-                            ls_Mats = Me.RE.Replace(lo_Match.Value, ls_NewBorderStr)
+                            ls_NewPage = Me.RE.Replace(lo_Match.Value, ls_NewPadding)
                             .Pattern = System.Text.RegularExpressions.Regex.Escape(lo_Match.Value)
-                            ls_Input = .Replace(ls_Input, ls_Mats)
+                            ls_Input = .Replace(ls_Input, ls_NewPage)
 
                         Catch
                         End Try

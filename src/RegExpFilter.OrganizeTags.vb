@@ -5,7 +5,7 @@ Partial Friend Class RegExpFilter
 
     Public Function OrganizeTags(ByVal FilePath As String, ByVal IsWebSpacing As Boolean) As Integer
         Dim Html As String
-        Dim Repl As Integer
+        Dim WriteResult As Integer
         Dim MatchRE As VBScript_RegExp_55.MatchCollection
         Dim I As Integer
         Dim LetterSpacing As Single
@@ -150,8 +150,8 @@ Partial Friend Class RegExpFilter
             ' Repeats until WriteTextToHtml returns 1; Cancel raises IOException instead of
             ' returning.
             Do
-                Repl = WriteTextToHtml(FilePath, Html)
-                If Repl = 1 Then Exit Do
+                WriteResult = WriteTextToHtml(FilePath, Html)
+                If WriteResult = 1 Then Exit Do
                 If MessageBox.Show(IOERROR_MESSAGE, ERROR_TITLE, MessageBoxButtons.RetryCancel, MessageBoxIcon.Error) = DialogResult.Cancel Then
                     Throw New System.IO.IOException
                 End If
