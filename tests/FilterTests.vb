@@ -21,7 +21,7 @@ Public Class FilterTests
     '---------------- MsoFilter
 
     <Fact>
-    Public Sub MyFilterWithoutVmlRemovesWordMarkup()
+    Public Sub MsoFilterWithoutVmlRemovesWordMarkup()
         Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, False),
             "<html xmlns:v=""urn:schemas-microsoft-com:vml"" xmlns:o=""urn:schemas-microsoft-com:office:office"">",
             "<head><xml><o:DocumentProperties>x</o:DocumentProperties></xml>",
@@ -37,7 +37,7 @@ Public Class FilterTests
     End Sub
 
     <Fact>
-    Public Sub MyFilterWithVmlKeepsTheVmlNamespaceAndElements()
+    Public Sub MsoFilterWithVmlKeepsTheVmlNamespaceAndElements()
         Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, True),
             "<html xmlns:o=""urn:schemas-microsoft-com:office:office"">",
             "<head><style>v\:* {behavior:url(#default#VML);} o\:* {behavior:url(#default#VML);}</style></head>",
@@ -49,7 +49,7 @@ Public Class FilterTests
     End Sub
 
     <Fact>
-    Public Sub MyFilterRecomputesThePaddingOfANamedPageWithABorder()
+    Public Sub MsoFilterRecomputesThePaddingOfANamedPageWithABorder()
         Dim html As String = Run(Sub(f) mFilter.MsoFilter(f, False),
             "<html><head><style>@page Section1",
             "	{size:595.3pt 841.9pt;",
